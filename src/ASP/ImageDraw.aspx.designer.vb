@@ -11,6 +11,7 @@ Namespace ASP
     <System.Runtime.CompilerServices.CompilerGlobalScope()>
     Public Class emr_imagedraw_aspx
         Inherits Global.EMR_ImageDraw
+        Implements System.Web.SessionState.IRequiresSessionState
 
         Private Shared __initialized As Boolean
         Private Shared __stringResource As Object
@@ -479,7 +480,7 @@ Namespace ASP
             UpdatePanel7 = panel
             panel.ContentTemplate = New CompiledTemplateBuilder(New BuildTemplateMethod(AddressOf Me.__BuildControl__control10))
             panel.ID = "UpdatePanel7"
-            CType(panel, IAttributeAccessor).SetAttribute("style", "width: 100%;")
+            TryCast(CObj(panel), IAttributeAccessor)?.SetAttribute("style", "width: 100%;")
             Return panel
         End Function
 
