@@ -8,7 +8,7 @@ PAGE="http://127.0.0.1:$HTTP/EMR/ImageDraw.aspx?MenuName=Graphical%20Assessment&
 
 install() {
   local need="" p
-  for p in mono-fastcgi-server4 nginx-light mariadb-server python3-pyftpdlib libgdiplus ca-certificates-mono; do
+  for p in mono-fastcgi-server4 nginx-light mariadb-server python3-pyftpdlib libgdiplus; do
     dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
   done
   if [ -n "$need" ]; then apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $need >/dev/null; fi
@@ -92,7 +92,7 @@ stop() {
 case "${1:-start}" in
   start) stop; start ;;
   stop) stop ;;
-  test) stop; rm -rf "$RUN"; start; trap stop EXIT
+  test) stop; rm -rf "$RUN"; trap stop EXIT; start
         dotnet test tests/ImageDraw.Tests.vbproj -nologo ;;
   *) echo "usage: bash run.sh [start|test|stop]" >&2; exit 2 ;;
 esac
