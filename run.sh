@@ -2,7 +2,7 @@
 # run.sh start | test | stop -- see README. Everything listens on 127.0.0.1 only; state lives in .run/.
 set -euo pipefail
 cd "$(dirname "$0")"
-ROOT=$PWD RUN=$PWD/.run SITE=$PWD/src
+RUN=$PWD/.run SITE=$PWD/src
 HTTP=8080 FCGI=9000 DB=3307 FTP=2121
 PAGE="http://127.0.0.1:$HTTP/EMR/ImageDraw.aspx?MenuName=Graphical%20Assessment&DoCode=D1&PT_NO=P1&VisitNo=V1"
 
