@@ -34,7 +34,7 @@ Public Class EMR_ImageDraw
         _genFn.CheckSession()
         If Not IsPostBack Then
             If Len(Request.Item("MenuName")) > 0 Then
-                divTitle.InnerHtml = Request.Item("MenuName")
+                divTitle.InnerText = Request.Item("MenuName")
             End If
             LoadImages()
 
@@ -77,6 +77,7 @@ Public Class EMR_ImageDraw
 
                 Dim dtOpSaved As New DataTable
                 Dim filepath As String = ""
+                Dim tempName As String = "OperSizeCheck" & Guid.NewGuid().ToString("N")
                 For Each dr In dtImage.Rows
                     count = count + 1
                     SaveFlag = ""
@@ -106,18 +107,20 @@ Public Class EMR_ImageDraw
                         End If
                     End If
 
-                    If File.Exists(Server.MapPath("..") + "/Documents/Temp/OperSizeCheck.png") Then
-                        File.Delete(Server.MapPath("..") + "/Documents/Temp/OperSizeCheck.png")
+                    If File.Exists(Server.MapPath("..") + "/Documents/Temp/" & tempName & ".png") Then
+                        File.Delete(Server.MapPath("..") + "/Documents/Temp/" & tempName & ".png")
                     End If
 
                     Dim sdata As String = GetImageDataAsBase64(filepath)
-                    Dim bytes As Byte() = Convert.FromBase64String(sdata.Split(",")(1))
-                    Dim fs As New FileStream(Server.MapPath("..") + "/Documents/Temp/OperSizeCheck.png", FileMode.CreateNew)
-                    fs.Write(bytes, 0, bytes.Length)
-                    fs.Close()
-                    fs.Dispose()
+                    If sdata IsNot Nothing Then
+                        Dim bytes As Byte() = Convert.FromBase64String(sdata.Split(",")(1))
+                        Dim fs As New FileStream(Server.MapPath("..") + "/Documents/Temp/" & tempName & ".png", FileMode.CreateNew)
+                        fs.Write(bytes, 0, bytes.Length)
+                        fs.Close()
+                        fs.Dispose()
+                    End If
                     Dim di As New IO.DirectoryInfo(Server.MapPath("..") + "/Documents/Temp/")
-                    Dim aryFi As IO.FileInfo() = di.GetFiles("OperSizeCheck.png")
+                    Dim aryFi As IO.FileInfo() = di.GetFiles(tempName & ".png")
                     Dim fiTemp As IO.FileInfo
                     For Each fiTemp In aryFi
                         Dim img As System.Drawing.Bitmap
@@ -125,36 +128,40 @@ Public Class EMR_ImageDraw
                         width = img.Width.ToString()
                         height = img.Height.ToString()
                         If Val(width) > 600 Then
-                            If File.Exists(Server.MapPath("..") + "/Documents/Temp/OperSizeCheckORG.png") Then
-                                File.Delete(Server.MapPath("..") + "/Documents/Temp/OperSizeCheckORG.png")
+                            If File.Exists(Server.MapPath("..") + "/Documents/Temp/" & tempName & "ORG.png") Then
+                                File.Delete(Server.MapPath("..") + "/Documents/Temp/" & tempName & "ORG.png")
                             End If
 
                             Dim imgnew As New Bitmap(CInt(img.Width * 0.5), CInt(img.Height * 0.5), PixelFormat.Format24bppRgb)
                             Dim grnew As Graphics = Graphics.FromImage(imgnew)
                             grnew.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             grnew.DrawImage(img, 0, 0, imgnew.Width, imgnew.Height)
-                            imgnew.Save(Server.MapPath("..") + "/Documents/Temp/OperSizeCheckORG.png")
-                            filepath = Server.MapPath("..") + "/Documents/Temp/OperSizeCheckORG.png"
+                            imgnew.Save(Server.MapPath("..") + "/Documents/Temp/" & tempName & "ORG.png")
+                            grnew.Dispose()
+                            imgnew.Dispose()
+                            filepath = Server.MapPath("..") + "/Documents/Temp/" & tempName & "ORG.png"
                             filepath = GetImageDataAsBase64(filepath)
                             Resize = True
                         End If
                         img.Dispose()
                     Next
-                    tblstr = tblstr & "<tr " & SaveFlag & " data-filename='" & filepath & "'  data-slno='" & dr.Item("OIN_SLNO") & "'>"
-                    tblstr = tblstr & "<td>" & count & "<input type='hidden' id='hdnImgEditor_" & dr.Item("OIN_SLNO") & "' /> </td><td style='white-space: normal; word-break: break-word;'>" & dr.Item("OIC_DESC") & "</td>"
+                    tblstr = tblstr & "<tr " & SaveFlag & " data-filename='" & HttpUtility.HtmlEncode(filepath) & "'  data-slno='" & dr.Item("OIN_SLNO") & "'>"
+                    tblstr = tblstr & "<td>" & count & "<input type='hidden' id='hdnImgEditor_" & dr.Item("OIN_SLNO") & "' /> </td><td style='white-space: normal; word-break: break-word;'>" & HttpUtility.HtmlEncode(dr.Item("OIC_DESC")) & "</td>"
                     If Resize = False Then
-                        tblstr = tblstr & "<td><img  src='" & filepath & "?" & DateTime.Now.Ticks.ToString & "' "
+                        tblstr = tblstr & "<td><img  src='" & HttpUtility.HtmlEncode(filepath) & "?" & DateTime.Now.Ticks.ToString & "' "
                     Else
-                        tblstr = tblstr & "<td><img  src='" & filepath & "' "
+                        tblstr = tblstr & "<td><img  src='" & HttpUtility.HtmlEncode(filepath) & "' "
                     End If
 
                     tblstr = tblstr & "style='float:left;width:40px;height:40px;vertical-align: middle;border: 1px solid #ccc4c4; padding: 3px; background-color: #f7f5f5;margin-right: 4px;' >"
 
-                    tblstr = tblstr & "<div style='float:left;white-space: normal; word-break: break-word;' class='ftpfile'>" & dr.Item("OIC_FILENAME") & "</div></td>"
+                    tblstr = tblstr & "<div style='float:left;white-space: normal; word-break: break-word;' class='ftpfile'>" & HttpUtility.HtmlEncode(dr.Item("OIC_FILENAME")) & "</div></td>"
                     tblstr = tblstr & "<td><input type='button' id='btnadd' class='btnadd NewButton' value='Add' /></td>"
 
                     tblstr = tblstr & "</tr>"
                 Next
+                File.Delete(Server.MapPath("..") + "/Documents/Temp/" & tempName & ".png")
+                File.Delete(Server.MapPath("..") + "/Documents/Temp/" & tempName & "ORG.png")
             End If
             tblstr = tblstr & "</tbody>"
             tblstr = tblstr & "</table>"
@@ -269,12 +276,12 @@ Public Class EMR_ImageDraw
 
     Private Function SaveImage(ByVal PatientId As String, ByVal ImageData As String, ByVal FileName As String, ByVal UniqueId As String) As String
         Dim dtscan As DataTable
-        Dim ImagePath As String = ImageData.Substring(0, ImageData.IndexOf(","))
-        ImageData = ImageData.Substring(ImageData.IndexOf(",") + 1)
         Dim genfn As New GenFunction
-        Dim bytes = Convert.FromBase64String(ImageData)
 
         Try
+            Dim ImagePath As String = ImageData.Substring(0, ImageData.IndexOf(","))
+            ImageData = ImageData.Substring(ImageData.IndexOf(",") + 1)
+            Dim bytes = Convert.FromBase64String(ImageData)
             Dim ftppath As String
             Dim FTPusname As String
             Dim FTPpw As String
@@ -305,7 +312,7 @@ Public Class EMR_ImageDraw
             If FileName = "" Then
                 Path = "/" & PatientId & "/" & "PatientImages" & "/" & ftpfilename
             Else
-                Path = "/" & PatientId & "/" & "PatientImages" & "/" & FileName
+                Path = "/" & PatientId & "/" & "PatientImages" & "/" & IO.Path.GetFileName(FileName)
             End If
 
             If genfn.FtpCreateFolder(ftppath, FTPusname, FTPpw, "/" & PatientId & "/" & "PatientImages") Then
@@ -313,7 +320,7 @@ Public Class EMR_ImageDraw
                     If FileName = "" Then
                         Return ftpfilename
                     Else
-                        Return FileName
+                        Return IO.Path.GetFileName(FileName)
                     End If
                 Else
 
@@ -471,10 +478,10 @@ Public Class EMR_ImageDraw
                     Dim ftpfilename As String = Me.UniqueID & "_" & DateTime.Now.ToString("yyyyMMddhhmmss") & Rnd(4000) & ".png"
                     Dim Path As String = ""
                     Try
-                        Path = "/" & Request.Item("pt_no") & "/" & "PatientImages" & "/" & CType(rptImage.Items(i).FindControl("hdnFileName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value
+                        Path = "/" & Request.Item("pt_no") & "/" & "PatientImages" & "/" & IO.Path.GetFileName(CType(rptImage.Items(i).FindControl("hdnFileName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value)
 
                         Dim ftpull As String = ""
-                        ftpull = ftppath & "/" & Path
+                        ftpull = ftppath & Path
                         Dim ftpRequest As Net.FtpWebRequest = CType(Net.FtpWebRequest.Create(ftpull), Net.FtpWebRequest)
                         ftpRequest.Credentials = New Net.NetworkCredential(FTPusname, FTPpw)
                         ftpRequest.Method = Net.WebRequestMethods.Ftp.DeleteFile
@@ -500,6 +507,7 @@ Public Class EMR_ImageDraw
         Catch ex As Exception
             Dim _GenFn As New GenFunction
             _GenFn.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            RunScript("ShowError('Error','Failed to Save Patient images');", False)
         End Try
     End Sub
 

@@ -42,6 +42,13 @@ Public Class ImageDrawTests
         Assert.Contains("data-filename='" & PageSession.Site & "/ImageStore/P1/Scans/Hand.png'", rows("4"))
         Assert.Contains("class=""TitleDisplay"">Graphical Assessment</div>", s.Html)
         Assert.Empty(s.DrawingSources())
+
+        ' Doctors opening lists at once each get theirs whole; an image missing from the store is still listed.
+        Dim counts As Integer() = Task.WhenAll(Enumerable.Range(0, 8).Select(Function(i) Task.Run(Function() New PageSession("P1").ListRows().Count))).Result
+        Assert.All(counts, Sub(n) Assert.Equal(3, n))
+        Dim ptNo As String = PageSession.NewPatient(), slno As String = New Random().Next(1000, Integer.MaxValue).ToString()
+        PageSession.Query("INSERT INTO OperationImage VALUES (@p0, 'Lost scan', 'Lost.png', 'Y', NULL, @p1, 'Scans')", slno, ptNo)
+        Assert.Equal({"1", "2", slno}, New PageSession(ptNo).ListRows().Keys.ToArray())
     End Sub
 
     <Fact>
@@ -76,18 +83,18 @@ Public Class ImageDrawTests
     Public Sub Save_StoresTheDrawingAndItsRemark_ASaveAfterADeleteRemovesThem()
         Dim ptNo As String = PageSession.NewPatient()
         Dim s As PageSession = AddImage(New PageSession(ptNo), "1", PageSession.RedPng)
-        s.Post("BtnSave", Changes(s.ItemField(0, "hdnimagedata"), PageSession.BluePng, s.ItemField(0, "txtRemarks"), "Swelling, left knee"))
+        s.Post("BtnSave", Changes(s.ItemField(0, "hdnimagedata"), PageSession.BluePng, s.ItemField(0, "txtRemarks"), "Swelling < 2 cm & tender"))
         Assert.Contains("ShowError('Info','Data Saved Successfully')", s.Html)
         Dim saved As DataTable = PageSession.Query("SELECT FILENAME, DESCRIPTION, OIN_SLNO FROM PatientImage WHERE PT_NO = @p0 AND VisitNo = 'V1' AND DoCode = 'D1'", ptNo)
         Assert.Equal(1, saved.Rows.Count)
-        Assert.Equal("Swelling, left knee", CStr(saved.Rows(0)("DESCRIPTION")))
+        Assert.Equal("Swelling < 2 cm & tender", CStr(saved.Rows(0)("DESCRIPTION")))
         Assert.Equal(1, CInt(saved.Rows(0)("OIN_SLNO")))
         Dim fileUrl As String = PageSession.Site & "/ImageStore/" & ptNo & "/PatientImages/" & saved.Rows(0)("FILENAME").ToString()
         Assert.Equal(Convert.FromBase64String(PageSession.BluePng.Split(","c)(1)), s.Client.GetByteArrayAsync(fileUrl).Result)
 
         Dim reopened As New PageSession(ptNo)
         Assert.StartsWith(fileUrl & "?", Assert.Single(reopened.DrawingSources()))
-        Assert.Contains(">Swelling, left knee</textarea>", reopened.Html.Replace(vbCrLf, ""))
+        Assert.Contains(">Swelling &lt; 2 cm &amp; tender</textarea>", reopened.Html.Replace(vbCrLf, ""))
         Assert.Contains("Class='ClsSelectedImg'", reopened.ListRows()("1"))
 
         reopened.Post(reopened.ItemField(0, "imgDelete"))

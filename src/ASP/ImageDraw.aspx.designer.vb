@@ -298,7 +298,7 @@ Namespace ASP
             Dim item As RepeaterItem
             Dim literal As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
             item = CType(literal.BindingContainer, RepeaterItem)
-            literal.SetDataBoundString(0, Convert.ToString(item.DataItem("Description"), CultureInfo.CurrentCulture))
+            literal.SetDataBoundString(0, HttpUtility.HtmlEncode(Convert.ToString(item.DataItem("Description"), CultureInfo.CurrentCulture)))
         End Sub
 
         <DebuggerNonUserCode()>
