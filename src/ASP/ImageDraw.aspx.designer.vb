@@ -480,6 +480,7 @@ Namespace ASP
             UpdatePanel7 = panel
             panel.ContentTemplate = New CompiledTemplateBuilder(New BuildTemplateMethod(AddressOf Me.__BuildControl__control10))
             panel.ID = "UpdatePanel7"
+            ' Mono's UpdatePanel lacks the IAttributeAccessor that the reference assemblies give it: CObj leaves the check to run time.
             TryCast(CObj(panel), IAttributeAccessor)?.SetAttribute("style", "width: 100%;")
             Return panel
         End Function
